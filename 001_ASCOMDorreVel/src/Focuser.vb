@@ -25,7 +25,7 @@ Public Class Focuser
 	''' Driver ID and descriptive string that shows in the Chooser
 	''' </summary>
 	''' <remarks></remarks>
-	Friend Shared driverID As String = "ASCOM.DorreVel.Focuser"
+	Friend Shared driverID As String = GetType(Focuser).FullName
 	''' <summary>
 	''' Driver Description that displays in the ASCOM Chooser
 	''' </summary>
