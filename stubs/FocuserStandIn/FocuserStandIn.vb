@@ -1,8 +1,8 @@
 ' Stand-in for the focuser hardware (a device, not rebuilt): it answers the drivers' serial
 ' commands on standard input and output, each ending in '#', so that socat can put it on a
 ' pseudo-terminal COM port. The first argument is its temperature in degrees; "none", or no
-' argument, means it has no sensor. It starts at position 1000 of 10000, moves 50 steps every
-' 50 ms, and writes each command it receives to standard error.
+' argument, means it has no sensor. It starts at position 1000 of 10000, moves 100 steps every
+' 20 ms, and writes each command it receives to standard error.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
@@ -10,8 +10,8 @@ Imports System.Threading
 
 Module FocuserStandIn
     Const MAXIMUM_POSITION As Integer = 10000
-    Const STEPS_PER_TICK As Integer = 50
-    Const TICK_MILLISECONDS As Integer = 50
+    Const STEPS_PER_TICK As Integer = 100
+    Const TICK_MILLISECONDS As Integer = 20
 
     ReadOnly output As Stream = Console.OpenStandardOutput()
     ReadOnly deviceLock As New Object
