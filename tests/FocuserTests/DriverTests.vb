@@ -51,6 +51,14 @@ Public Class DriverTests
     End Sub
 
     <Theory, MemberData(NameOf(Drivers))>
+    Public Sub Connect_WithoutTheDevice_ThrowsAndStaysDisconnected(ByVal progId As String)
+        Call New Profile With {.DeviceType = "Focuser"}.WriteValue(progId, "COM Port 1", "8")
+        Dim focuser = DirectCast(CreateObject(progId), IFocuserV2)
+        Assert.ThrowsAny(Of Exception)(Sub() focuser.Connected = True)
+        Assert.False(focuser.Connected)
+    End Sub
+
+    <Theory, MemberData(NameOf(Drivers))>
     Public Sub Move_SmallMovesFinishAtOnce_LargeOnesRunInTheBackground(ByVal progId As String)
         WithConnected(progId, "21.5",
             Sub(focuser, standIn)
