@@ -1,7 +1,6 @@
 ' Stand-in for the ASCOM Platform's Profile store. Each driver's values are kept in a file of
 ' their own, <folder>/<DeviceType>/<DriverID>.txt, one "name=value" a line; the folder is the
 ' one that ASCOM_PROFILE_DIR names, else ~/.ascom/Profile.
-Imports System.IO
 
 Namespace ASCOM.Utilities
     Public Class Profile

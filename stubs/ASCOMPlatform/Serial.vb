@@ -2,9 +2,6 @@
 ' that ASCOM_SERIAL_DIR names, else ~/.ascom/Serial (a pseudo-terminal that socat links there,
 ' say). It is opened as a file because Mono's SerialPort cannot open a pseudo-terminal, so the
 ' line speed is only kept; replies are read through poll(2) so that ReceiveTimeout holds.
-Imports System.IO
-Imports System.Runtime.InteropServices
-Imports System.Text
 
 Namespace ASCOM.Utilities
     Public Enum SerialSpeed

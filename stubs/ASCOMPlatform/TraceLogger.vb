@@ -1,7 +1,6 @@
 ' Stand-in for the ASCOM Platform's TraceLogger. While Enabled, each message is written to the log
 ' file ASCOM.<type>.<date.time>.txt in the folder that ASCOM_LOG_DIR names, else ~/.ascom/Logs;
 ' while not enabled, nothing is written.
-Imports System.IO
 
 Namespace ASCOM.Utilities
     Public Class TraceLogger

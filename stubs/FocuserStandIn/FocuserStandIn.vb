@@ -3,10 +3,6 @@
 ' pseudo-terminal COM port. The first argument is its temperature in degrees; "none", or no
 ' argument, means it has no sensor. It starts at position 1000 of 10000, moves 100 steps every
 ' 20 ms, and writes each command it receives to standard error.
-Imports System.Globalization
-Imports System.IO
-Imports System.Text
-Imports System.Threading
 
 Module FocuserStandIn
     Const MAXIMUM_POSITION As Integer = 10000

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Threading
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>The driver jobs, each through a driver created by its ProgID as the utility does.</summary>

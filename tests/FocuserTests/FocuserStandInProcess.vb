@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Threading
-
 ''' <summary>
 ''' Puts the focuser stand-in on the COM port that a driver's profile names, through socat as the
 ''' README does, and keeps the commands that it writes to standard error. The profile, serial
