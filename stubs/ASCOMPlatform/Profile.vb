@@ -29,8 +29,7 @@ Namespace ASCOM.Utilities
         End Sub
 
         Private Function FileOf(ByVal DriverID As String) As String
-            Dim folder = If(Environment.GetEnvironmentVariable("ASCOM_PROFILE_DIR"),
-                            Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".ascom", "Profile"))
+            Dim folder = FolderFromSetting("ASCOM_PROFILE_DIR", "Profile")
             Return Path.Combine(folder, DeviceType, DriverID & ".txt")
         End Function
 

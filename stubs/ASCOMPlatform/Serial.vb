@@ -22,8 +22,7 @@ Namespace ASCOM.Utilities
             End Get
             Set(ByVal value As Boolean)
                 If value AndAlso device Is Nothing Then
-                    Dim folder = If(Environment.GetEnvironmentVariable("ASCOM_SERIAL_DIR"),
-                                    Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".ascom", "Serial"))
+                    Dim folder = FolderFromSetting("ASCOM_SERIAL_DIR", "Serial")
                     device = New FileStream(Path.Combine(folder, "COM" & Me.Port), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                 ElseIf Not value AndAlso device IsNot Nothing Then
                     device.Dispose()

@@ -33,8 +33,7 @@ Namespace ASCOM.Utilities
             If Not Enabled Then Return
             SyncLock Me
                 If writer Is Nothing Then
-                    Dim folder = If(Environment.GetEnvironmentVariable("ASCOM_LOG_DIR"),
-                                    Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".ascom", "Logs"))
+                    Dim folder = FolderFromSetting("ASCOM_LOG_DIR", "Logs")
                     Directory.CreateDirectory(folder)
                     Dim name = If(logFileName <> "", logFileName, $"ASCOM.{logFileType}.{DateTime.Now:yyyyMMdd.HHmmss.fff}.txt")
                     writer = New StreamWriter(New FileStream(Path.Combine(folder, name), FileMode.Append, FileAccess.Write, FileShare.ReadWrite)) With {.AutoFlush = True}
