@@ -145,6 +145,9 @@ Module CodeModule
                     focuserIsMoving = False
                     TL.LogMessage("MoveFocuser " & Thread.CurrentThread.ManagedThreadId, "Ignoring move to current position because we are already there! IsMoving: " & focuserIsMoving)
                 End If
+            Else
+                ' A relative focuser is not moved, so nothing else clears this flag.
+                focuserIsMoving = False
             End If
             sw.Stop()
             TL.LogMessage("MoveFocuser " & Thread.CurrentThread.ManagedThreadId, "  Completed, Elapsed time: " & sw.Elapsed.TotalMilliseconds.ToString("0.0") & "ms")

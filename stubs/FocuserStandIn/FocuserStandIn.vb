@@ -1,8 +1,9 @@
 ' Stand-in for the focuser hardware (a device, not rebuilt): it answers the drivers' serial
 ' commands on standard input and output, each ending in '#', so that socat can put it on a
 ' pseudo-terminal COM port. The first argument is its temperature in degrees; "none", or no
-' argument, means it has no sensor. It starts at position 1000 of 10000, moves 100 steps every
-' 20 ms, and writes each command it receives to standard error.
+' argument, means it has no sensor; a second argument "relative" makes it report itself as a
+' relative focuser. It starts at position 1000 of 10000, moves 100 steps every 20 ms, and writes
+' each command it receives to standard error.
 
 Module FocuserStandIn
     Const MAXIMUM_POSITION As Integer = 10000
@@ -15,12 +16,14 @@ Module FocuserStandIn
     Dim target As Integer = 1000
     Dim moving As Boolean
     Dim temperature As String = "N/A"
+    Dim absolute As String = "A1"
 
     Sub Main(ByVal args As String())
         If args.Length > 0 AndAlso args(0) <> "none" Then
             ' Half degrees, as 16-bit two's complement below zero.
             temperature = (CInt(Math.Round(Double.Parse(args(0), CultureInfo.InvariantCulture) * 2)) And &HFFFF).ToString()
         End If
+        If args.Length > 1 AndAlso args(1) = "relative" Then absolute = "A0"
         Dim input = Console.OpenStandardInput()
         Dim command As New StringBuilder
         Do
@@ -47,7 +50,7 @@ Module FocuserStandIn
             Case "?S" : Reply("S5")
             Case "?B" : Reply("B0")
             Case "?D" : Reply("D0")
-            Case "?A" : Reply("A1")
+            Case "?A" : Reply(absolute)
             Case "?T" : Reply("T" & temperature)
             Case "?1", "?2", "?a", "?b", "?c", "?d", "?e", "?f", "?g" : Reply(command.Substring(1) & "0")
             Case "CH" : target = position

@@ -74,6 +74,16 @@ Public Class DriverTests
     End Sub
 
     <Theory, MemberData(NameOf(Drivers))>
+    Public Sub Move_OnARelativeFocuser_LeavesItStill(ByVal progId As String)
+        WithConnected(progId, "21.5 relative",
+            Sub(focuser, standIn)
+                Assert.False(focuser.Absolute)
+                focuser.Move(2000)
+                Assert.False(focuser.IsMoving)
+            End Sub)
+    End Sub
+
+    <Theory, MemberData(NameOf(Drivers))>
     Public Sub Move_ClampsTheTargetTo0AndMaxStep(ByVal progId As String)
         WithConnected(progId, "21.5",
             Sub(focuser, standIn)
