@@ -219,8 +219,10 @@ Module CodeModule
                 Loop
                 TL.LogMessage("WaitForFocuser " & Thread.CurrentThread.ManagedThreadId, "Wait completed")
             Else
-                TL.LogMessage("WaitForFocuser " & Thread.CurrentThread.ManagedThreadId, $"***** Failed to get mutex within {SERIAL_MUTEX_WAIT_TIMEOUT} seconds, throwing exception")
-                Throw New DriverException($"WaitForFocuser - Brightwater driver on thread {Thread.CurrentThread.ManagedThreadId} could not get the serial mutex within {SERIAL_MUTEX_WAIT_TIMEOUT} seconds.", &H80040500)
+                TL.LogMessage("WaitForFocuser " & Thread.CurrentThread.ManagedThreadId, $"***** Failed to get mutex within {SERIAL_MUTEX_WAIT_TIMEOUT} seconds, giving up the move")
+                ' Only a synchronous move has a caller to catch this; on the background thread it
+                ' would end the whole process.
+                If isSynchronousMove Then Throw New DriverException($"WaitForFocuser - Brightwater driver on thread {Thread.CurrentThread.ManagedThreadId} could not get the serial mutex within {SERIAL_MUTEX_WAIT_TIMEOUT} seconds.", &H80040500)
             End If
 
         Finally
