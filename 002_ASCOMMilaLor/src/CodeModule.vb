@@ -55,9 +55,10 @@ Module CodeModule
         Dim P As Profile
         P = New Profile
         P.DeviceType = "Focuser"
-        ' Only registration is done here. A False value just releases the Profile COM object.
         If bRegister Then
             P.Register(Focuser.driverID, Focuser.driverDescription)
+        Else
+            P.Unregister(Focuser.driverID)
         End If
         Try
 

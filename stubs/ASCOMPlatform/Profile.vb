@@ -25,6 +25,11 @@ Namespace ASCOM.Utilities
             WriteValue(DriverID, "", Description)
         End Sub
 
+        ''' <summary>Removes the driver, with all its values.</summary>
+        Public Sub Unregister(ByVal DriverID As String)
+            If File.Exists(FileOf(DriverID)) Then File.Delete(FileOf(DriverID))
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
