@@ -189,7 +189,7 @@ Public Class Focuser
 			' Get the driver version, build number and revision number
 			Dim driverVersionInfo As Version = Assembly.GetExecutingAssembly.GetName.Version
 
-			Dim driverVersionString As String = driverVersionInfo.Major & "." & driverVersionInfo.MajorRevision
+			Dim driverVersionString As String = driverVersionInfo.Major & "." & driverVersionInfo.Minor
 
 			TL.LogMessage("DriverVersion Get " & Thread.CurrentThread.ManagedThreadId, driverVersionString)
 			Return driverVersionString
