@@ -103,6 +103,7 @@ Public Class UtilForm
             ZalbemexFocuser.tempcomp = False
             SetTracking.Text = "Tracking ON"
             TrackingLab.Visible = False
+            SetupBut.Enabled = True
         End If
         Timer1.Enabled = False
         ZalbemexFocuser.tempcomp = False

@@ -72,11 +72,14 @@ Public Class UtilFormTests
     Public Sub Disconnect_ClearsTheFieldsAndIsReadyToConnect()
         WithConnectedForm("ASCOM.MilaLor.Focuser",
             Sub(form, standIn)
+                form.SetTracking.PerformClick()
                 form.DisconnectBut.PerformClick()
                 Assert.Equal("", form.PositionTextBox.Text)
                 Assert.Equal("", form.TempTextBox.Text)
                 Assert.True(form.ConnectBut.Enabled And form.focuserButton1.Enabled)
-                Assert.False(form.StepInBut.Enabled Or form.DisconnectBut.Enabled)
+                Assert.False(form.StepInBut.Enabled Or form.DisconnectBut.Enabled Or form.TrackingLab.Visible)
+                Assert.True(form.SetupBut.Enabled)
+                Assert.Equal("CTF", standIn.Commands().Last(Function(c) c.StartsWith("CT")))
             End Sub)
     End Sub
 End Class
