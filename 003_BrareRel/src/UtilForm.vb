@@ -289,6 +289,7 @@ Public Class UtilForm
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' Skips the tick while a move is running. IsMoving is re-read below so that temperature is
         ' only read while the focuser is idle.
+        FocuserIsMoving = ZalbemexFocuser.IsMoving
         If FocuserIsMoving = True Then
             Exit Sub
         End If

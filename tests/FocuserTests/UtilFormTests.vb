@@ -82,4 +82,26 @@ Public Class UtilFormTests
                 Assert.Equal("CTF", standIn.Commands().Last(Function(c) c.StartsWith("CT")))
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Timer_RefreshesTheTemperature_AgainAfterATickDuringAMove()
+        WithConnectedForm("ASCOM.MilaLor.Focuser",
+            Sub(form, standIn)
+                form.Timer1.Interval = 50
+                ' Another client of the driver moves the focuser while the timer ticks.
+                Dim otherClient = DirectCast(CreateObject("ASCOM.MilaLor.Focuser"), IFocuserV2)
+                otherClient.Move(9000)
+                While otherClient.IsMoving
+                    Application.DoEvents()
+                    Thread.Sleep(20)
+                End While
+                Dim temperatureReads = standIn.Commands().Where(Function(c) c = "?T").Count()
+                Dim ticking = Stopwatch.StartNew()
+                While ticking.ElapsedMilliseconds < 500
+                    Application.DoEvents()
+                    Thread.Sleep(20)
+                End While
+                Assert.True(standIn.Commands().Where(Function(c) c = "?T").Count() > temperatureReads)
+            End Sub)
+    End Sub
 End Class
