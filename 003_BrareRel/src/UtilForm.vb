@@ -14,7 +14,7 @@ Public Class UtilForm
     Dim FocuserIsMoving As Boolean
     Dim MoveBut As Boolean
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub UtilForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ConnectActive()
         focuserButton1.Checked = True
         TrackingLab.Visible = False
