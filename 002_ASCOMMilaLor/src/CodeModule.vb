@@ -494,22 +494,22 @@ Module CodeModule
                     ' 16-bit two's complement. For example, "T51" gives 51, so the fraction bit is
                     ' 1 and the whole part is 25, giving 25.5. "T65526" gives 65526 Xor 65535 = 9,
                     ' plus 1 = 10, which is 5.0 and then -5.0.
-                    fpart = Convert.ToInt32(Strings.Right(localresponse, Len(localresponse) - 1)) ' Convert the response value to an integer
+                    ipart = Convert.ToInt32(Strings.Right(localresponse, Len(localresponse) - 1)) ' Convert the response value to an integer
 
-                    If fpart > 255 Then ' It is a negative value, reverse the twos complement
-                        fpart = fpart Xor 65535 ' XOR the value with 65535 to reverse all the bits
-                        fpart += 1 ' Increment the value by 1
+                    If ipart > 255 Then ' It is a negative value, reverse the twos complement
+                        ipart = ipart Xor 65535 ' XOR the value with 65535 to reverse all the bits
+                        ipart += 1 ' Increment the value by 1
                         signed = True ' Indicate that the value is negative
                     Else
                         signed = False ' Indicate that the value is positive
                     End If
 
                     ' The fraction bit must be taken before the shift below discards it.
-                    ipart = fpart And CInt(1) ' Extract the temperature decimal fraction value
-                    fpart >>= 1 ' Shift the value so that we just have the integer value, the decimal fraction is not thrown away
+                    fpart = ipart And 1 ' Extract the temperature decimal fraction value
+                    ipart >>= 1 ' Shift the value so that we just have the integer value, the decimal fraction is not thrown away
 
-                    focuserTemperature = fpart 'Start the temperature with the integer value
-                    If ipart = 1 Then focuserTemperature += 0.5 ' Add the ,5 component if required
+                    focuserTemperature = ipart 'Start the temperature with the integer value
+                    If fpart = 1 Then focuserTemperature += 0.5 ' Add the ,5 component if required
                     If signed Then focuserTemperature *= -1 ' Coerce the value negative if required
                     lastTemperatureValue = focuserTemperature ' Set the system temperature value
                 End If
