@@ -114,7 +114,7 @@ Module CodeModule
                     ' sometimes returns the DONE response early. This is an easy work-around rather thanh trying to sort out the HC firmware!
                     ' SynchronousMoves parameter now ignored but kept in the codebase in case it is required in future
 
-                    If (Math.Abs(difference) > 130) And focuserMovesAsynchronously Then
+                    If (Math.Abs(difference) > SYNCHRONOUS_MOVE_LIMIT) And focuserMovesAsynchronously Then
                         TL.LogMessage("MoveFocuser " & Thread.CurrentThread.ManagedThreadId, $"Initiating asynchronous move with command {moveCommand}")
                         ' A False value makes a second read failure be logged and swallowed
                         ' instead of thrown.
@@ -203,7 +203,7 @@ Module CodeModule
                         ' This count is never reset, so two failed reads anywhere in one move end
                         ' the wait, whether or not they come one after the other.
                         retryCount += 1
-                        If retryCount = 2 Then
+                        If retryCount = WAIT_FOR_FOCUSER_RETRY_COUNT Then
                             ' Second attempt failed so it is time to give up!
                             moveCheck = True 'Give up trying to get the focuser to move
                             ' A synchronous move passes the exception up to the caller. A
@@ -320,10 +320,10 @@ Module CodeModule
         Do
             ' There are up to five attempts. The first runs at once and the rest come after 200 ms
             ' pauses, adding at most 800 ms of sleep.
-            If (retries > 0) Then Threading.Thread.Sleep(200)
+            If (retries > 0) Then Threading.Thread.Sleep(GETTEMPVAL_RETRY_INTERVAL)
             GetTempVal()
             retries += 1
-        Loop Until (retries = 5) Or temperatureIsAvailable
+        Loop Until (retries = GETTEMPVAL_RETRY_COUNT) Or temperatureIsAvailable
         TL.LogMessage("GetAllData", "Number of retries: " & CStr(retries) & ", Temperature Available: " & temperatureIsAvailable.ToString)
         ' Sensor presence is decided once, from these attempts at connect time.
         temperatureSensorIsPresent = temperatureIsAvailable
