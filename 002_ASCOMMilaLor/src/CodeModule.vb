@@ -102,11 +102,11 @@ Module CodeModule
                         difference = focuserPosition - newPosition
                         ' For example, position 1000 and target 800 give "CI200". Position 800 and
                         ' target 1000 give "CO200".
-                        moveCommand = String.Format("CI{0}", Convert.ToString(difference))
+                        moveCommand = String.Format("CI{0}", difference)
                     Else
                         ' Move focuser out
                         difference = newPosition - focuserPosition
-                        moveCommand = String.Format("CO{0}", Convert.ToString(difference))
+                        moveCommand = String.Format("CO{0}", difference)
                     End If
 
                     ' Start moveFocuser on its own thread and allow it to run asynchronously or not based on SynchronousMoves in the configuration
@@ -324,7 +324,7 @@ Module CodeModule
             GetTempVal()
             retries += 1
         Loop Until (retries = GETTEMPVAL_RETRY_COUNT) Or temperatureIsAvailable
-        TL.LogMessage("GetAllData", "Number of retries: " & CStr(retries) & ", Temperature Available: " & temperatureIsAvailable.ToString)
+        TL.LogMessage("GetAllData", "Number of retries: " & retries & ", Temperature Available: " & temperatureIsAvailable.ToString)
         ' Sensor presence is decided once, from these attempts at connect time.
         temperatureSensorIsPresent = temperatureIsAvailable
         GetCurrentFocuserPosition()
