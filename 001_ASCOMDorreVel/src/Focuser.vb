@@ -173,11 +173,9 @@ Public Class Focuser
 	''' <value>The descriptive string is "EltaFen Driver2 Version" followed by the driver version.</value>
 	Public ReadOnly Property DriverInfo() As String Implements IFocuserV2.DriverInfo
 		Get
-			' This local hides the shared driverDescription field, so the Chooser text is not what
-			' is returned here.
-			Dim driverDescription As String = "EltaFen Driver2 Version " & Assembly.GetExecutingAssembly.GetName.Version.ToString()
-			TL.LogMessage("DriverInfo Get " & Thread.CurrentThread.ManagedThreadId, driverDescription)
-			Return driverDescription
+			Dim driverInfoString As String = "EltaFen Driver2 Version " & Assembly.GetExecutingAssembly.GetName.Version.ToString()
+			TL.LogMessage("DriverInfo Get " & Thread.CurrentThread.ManagedThreadId, driverInfoString)
+			Return driverInfoString
 		End Get
 	End Property
 
