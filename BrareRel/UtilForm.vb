@@ -12,7 +12,7 @@ Public Class UtilForm
     Dim FocuserConnected As Boolean
     Dim TemperatureAvailable As Boolean
     Dim FocuserIsMoving As Boolean
-    Dim MoveBut As Boolean
+    Dim MoveButHeld As Boolean
 
     Private Sub UtilForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ConnectActive()
@@ -241,41 +241,41 @@ Public Class UtilForm
 
     Private Sub MoveInBut_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MoveInBut.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            MoveBut = True
+            MoveButHeld = True
         End If
-        ' Repeats moves one increment at a time until MouseUp clears MoveBut. MouseUp can only run
+        ' Repeats moves one increment at a time until MouseUp clears MoveButHeld. MouseUp can only run
         ' during the DoEvents calls inside MoveFocuser. The loop also ends at position 0.
-        Do While MoveBut = True
+        Do While MoveButHeld = True
             If CurrentPosition > 0 Then
                 MoveVal = CurrentPosition - MoveInOutVal.Value
                 MoveFocuser()
             Else
-                MoveBut = False
+                MoveButHeld = False
             End If
         Loop
     End Sub
 
     Private Sub MoveInBut_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MoveInBut.MouseUp
-        MoveBut = False
+        MoveButHeld = False
     End Sub
 
     Private Sub MoveOutBut_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MoveOutBut.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            MoveBut = True
+            MoveButHeld = True
         End If
         ' Same as the inward loop, but the limit is MaxVal instead of 0.
-        Do While MoveBut = True
+        Do While MoveButHeld = True
             If CurrentPosition < MaxVal Then
                 MoveVal = CurrentPosition + MoveInOutVal.Value
                 MoveFocuser()
             Else
-                MoveBut = False
+                MoveButHeld = False
             End If
         Loop
     End Sub
 
     Private Sub MoveOutBut_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MoveOutBut.MouseUp
-        MoveBut = False
+        MoveButHeld = False
     End Sub
 
     Private Sub OnTopChk_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OnTopChk.CheckedChanged
