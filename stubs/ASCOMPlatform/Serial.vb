@@ -63,9 +63,16 @@ Namespace ASCOM.Utilities
             Return one(0)
         End Function
 
+        ''' <summary>A poll that a signal interrupts (Mono stops threads with them for garbage
+        ''' collection) polls again for the time that is left.</summary>
         Private Function ByteWaiting(ByVal milliseconds As Integer) As Boolean
             Dim fd As New PollFd With {.fd = Descriptor(), .events = POLLIN}
-            Return poll(fd, 1, milliseconds) > 0
+            Dim deadline = DateTime.UtcNow.AddMilliseconds(milliseconds)
+            Dim ready = poll(fd, 1, milliseconds)
+            Do While ready < 0 AndAlso Marshal.GetLastWin32Error() = EINTR
+                ready = poll(fd, 1, CInt(Math.Max(0, (deadline - DateTime.UtcNow).TotalMilliseconds)))
+            Loop
+            Return ready > 0
         End Function
 
         Private Function Descriptor() As Integer
@@ -74,6 +81,7 @@ Namespace ASCOM.Utilities
         End Function
 
         Private Const POLLIN As Short = 1
+        Private Const EINTR As Integer = 4
 
         <StructLayout(LayoutKind.Sequential)>
         Private Structure PollFd
@@ -82,7 +90,7 @@ Namespace ASCOM.Utilities
             Public revents As Short
         End Structure
 
-        <DllImport("libc")>
+        <DllImport("libc", SetLastError:=True)>
         Private Shared Function poll(ByRef fds As PollFd, ByVal nfds As UInteger, ByVal timeout As Integer) As Integer
         End Function
 
